@@ -17,8 +17,9 @@ Public Class HabitTracker
     Public Sub InitializeGame()
         ' GameState is set here, which is what IsGameLoaded reports.
         GameState = True
-        ' Tasks are appended, not replaced, so calling this again adds the task list a second
-        ' time.
+        ' Tasks and rewards start empty, so calling this again loads them afresh.
+        TaskList.Clear()
+        RewardSystem.Clear()
         LoadTasks("tasks.txt")
         LoadRewards("rewards.txt")
         Console.WriteLine("Game initialized successfully!")
@@ -219,7 +220,7 @@ Public Class HabitTracker
             Console.WriteLine("Rewards loaded from file.")
         Else
             Console.WriteLine("Reward file not found. Using default rewards.")
-            ' Add throws if a key already exists, so this assumes RewardSystem starts empty.
+            ' Add throws if a key already exists. InitializeGame empties RewardSystem first.
             RewardSystem.Add(100, "Bronze Trophy")
             RewardSystem.Add(250, "Silver Trophy")
             RewardSystem.Add(500, "Gold Trophy")
@@ -274,7 +275,8 @@ Public Class HabitTracker
 
     'Assigns streak bonus
     Public Function CalculateStreakBonus() As Integer
-        Dim streakDays As Integer
+        ' The longest streak is the highest completion count of any task, 0 with no progress.
+        Dim streakDays As Integer = UserProgress.Values.DefaultIfEmpty(0).Max()
         Dim bonusPoints As Integer = streakDays * 5 ' Each streak day adds 5 extra points
         Return bonusPoints
     End Function
@@ -510,7 +512,7 @@ Public Class HabitTracker
 
     'Task competition with a friend
     Public Function GetChallengeResult(friendProgress As Dictionary(Of String, Integer)) As String
-        Dim userScore = CalculatePoints()
+        Dim userScore = UserProgress.Values.Sum()
         Dim friendScore = friendProgress.Values.Sum()
 
         If userScore > friendScore Then

@@ -25,6 +25,9 @@ Public Class TrafficSimulator
     ' AI-based traffic optimization
     Private OptimizationEnabled As Boolean = False
 
+    ' Timer that drives the simulation loop, kept here so it lives as long as the simulator
+    Private SimulationTimer As System.Threading.Timer
+
     ' Initialize the simulation environment
     Public Sub InitializeSimulation()
         ' Dictionary.Add throws on a duplicate key, so a second call needs ResetSimulation first.
@@ -45,7 +48,7 @@ Public Class TrafficSimulator
     Public Sub StartSimulation()
         ' Due time 0 runs the first update at once, then every 1000 ms. Callbacks run on
         ' thread-pool threads and can overlap if one update takes longer than the period.
-        Dim simulationTimer As New System.Threading.Timer(AddressOf UpdateSimulation, Nothing, 0, 1000) ' Update every second
+        SimulationTimer = New System.Threading.Timer(AddressOf UpdateSimulation, Nothing, 0, 1000) ' Update every second
         Console.WriteLine("Simulation started. Updating every second...")
     End Sub
 
@@ -160,7 +163,7 @@ Public Class TrafficSimulator
 
     ' Function 5: Check if the system is under heavy traffic
     Public Function IsSystemUnderHeavyTraffic() As Boolean
-        Dim totalVehicles
+        Dim totalVehicles = GetTotalVehicles()
         Return totalVehicles > Roads.Count * 0.5
     End Function
 
@@ -218,6 +221,16 @@ Public Class TrafficSimulator
             For Each road In Roads.Values
                 road.Capacity /= 0.75 ' Restore capacity
             Next
+        End If
+    End Sub
+
+    ' Register an emergency vehicle on a road
+    Public Sub AddEmergencyVehicle(vehicleID As String, startingRoad As String)
+        If Roads.ContainsKey(startingRoad) Then
+            EmergencyVehicles(vehicleID) = New VehicleInfo(vehicleID, startingRoad)
+            Console.WriteLine($"Emergency vehicle {vehicleID} added to {startingRoad}.")
+        Else
+            Console.WriteLine($"Error: {startingRoad} does not exist.")
         End If
     End Sub
 
@@ -285,14 +298,15 @@ Public Class TrafficSimulator
     ' Enhancement 7: Road closure feature
     Public Sub CloseRoad(roadID As String, durationInSeconds As Integer)
         If Roads.ContainsKey(roadID) Then
+            Dim originalCapacity = Roads(roadID).Capacity
             Roads(roadID).Capacity = 0
             Console.WriteLine($"{roadID} closed for {durationInSeconds} seconds.")
 
             ' The continuation runs on a thread-pool thread after the delay and reopens the road
-            ' at a fixed 100, whatever it held before. RoadB (150) comes back at 100. The
-            ' multiplication is checked, so more than 2147483 seconds throws OverflowException.
-            ' Task.Delay rejects negatives other than -1.
-            Task.Delay(durationInSeconds * 1000).ContinueWith(Sub(t) Roads(roadID).Capacity = 100)
+            ' at the capacity it held before, so RoadB comes back at 150. The multiplication is
+            ' checked, so more than 2147483 seconds throws OverflowException. Task.Delay rejects
+            ' negatives other than -1.
+            Task.Delay(durationInSeconds * 1000).ContinueWith(Sub(t) Roads(roadID).Capacity = originalCapacity)
         Else
             Console.WriteLine($"Error: Road {roadID} does not exist.")
         End If
@@ -431,7 +445,7 @@ Public Class TrafficSimulator
 
     ' Enhancement 48: Predict traffic light queue lengths
     Public Function PredictQueueLength(lightID As String) As Integer
-        Dim vehiclesWaiting
+        Dim vehiclesWaiting = Vehicles.Where(Function(v) v.CurrentRoad = lightID).Count()
         If TrafficLights.ContainsKey(lightID) Then
             Dim light = TrafficLights(lightID)
             Dim queueLength = vehiclesWaiting * (light.RedDuration / (light.GreenDuration + light.RedDuration))
@@ -529,6 +543,8 @@ Public Class TrafficSimulator
         Dim efficiency As New Dictionary(Of String, Double)
         Dim vehiclesIn, vehiclesOut
         For Each road In Roads.Values
+            vehiclesIn = road.VehicleCount
+            vehiclesOut = road.Capacity - road.VehicleCount
             efficiency(road.ID) = (vehiclesIn / (vehiclesIn + vehiclesOut + 1)) * 100
         Next
         Return efficiency
@@ -615,7 +631,7 @@ Public Class TrafficSimulator
     ' Adjust traffic light timings based on congestion
     Public Function OptimizeTrafficLightTimings() As Boolean
         Dim optimized As Boolean = False
-        Dim congestionLevel
+        Dim congestionLevel = GetAverageVehiclesPerRoad()
         For Each light In TrafficLights.Values
             If congestionLevel > 0 Then
                 ' The floors keep green at 10 or more and red at 5 or more.
