@@ -56,10 +56,5 @@ Module TestHelpers
     End Function
 
     ' One filled simulator for the tests that change none of its roads, vehicles or lights
-    ReadOnly FilledSimulator As New Lazy(Of TrafficSimulator)(Function() FillRoadA(MakeSimulator()))
-
-    ' The shared filled simulator
-    Function Filled() As TrafficSimulator
-        Return FilledSimulator.Value
-    End Function
+    Friend ReadOnly Filled As New Lazy(Of TrafficSimulator)(Function() FillRoadA(MakeSimulator()))
 End Module

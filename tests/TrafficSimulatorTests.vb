@@ -45,7 +45,7 @@ Public Class TrafficSimulatorTests
     ' T3: with RoadA full, RoadA is congested and the other roads are empty
     <Fact>
     Sub ReportsRoadAndLightStatus()
-        Dim sim = Filled()
+        Dim sim = Filled.Value
         Assert.Equal(100 / 3, sim.GetAverageVehiclesPerRoad(), 6)
         Assert.True(sim.IsRoadCongested("RoadA"))
         Assert.False(sim.IsRoadCongested("RoadB"))
@@ -62,7 +62,7 @@ Public Class TrafficSimulatorTests
     ' T4: the reports read RoadA full at 100 and the other roads empty
     <Fact>
     Sub ReportsTraffic()
-        Dim sim = Filled()
+        Dim sim = Filled.Value
         Dim report = sim.GetSimulationReport()
         Assert.Contains("Total Vehicles: 20", report)
         Assert.Contains("Average Vehicle Count: 33.33", report)
@@ -129,10 +129,10 @@ Public Class TrafficSimulatorTests
         Assert.False(sim.CheckEmergencyCongestion())
 
         ' Closed, RoadA stays at 100 vehicles whatever the ticks do.
-        printed = Capture(Sub()
-                              sim.CloseRoad("RoadA", 600)
-                              sim.AddEmergencyVehicle("Ambulance1", "RoadA")
-                          End Sub)
+        Capture(Sub()
+                    sim.CloseRoad("RoadA", 600)
+                    sim.AddEmergencyVehicle("Ambulance1", "RoadA")
+                End Sub)
         Assert.True(sim.CheckEmergencyCongestion())
         printed = Capture(Sub() sim.PrioritizeEmergencyVehicles())
         Assert.Contains("Ambulance1 prioritized on RoadA.", printed)
@@ -144,7 +144,7 @@ Public Class TrafficSimulatorTests
     ' T8: accidents are logged, the light ones resolved, and they raise the road's risk
     <Fact>
     Sub HandlesAccidents()
-        Dim sim = Filled()
+        Dim sim = Filled.Value
         Dim impact = 0.0
         Dim risk = 0.0
         Dim printed = Capture(Sub()
@@ -232,7 +232,7 @@ Public Class TrafficSimulatorTests
     ' T12: the what-if predictions scale the fleet and the counted vehicles
     <Fact>
     Sub PredictsWhatIf()
-        Dim sim = Filled()
+        Dim sim = Filled.Value
         Assert.False(sim.PredictCongestion(5))
         Assert.True(sim.PredictCongestion(200))
         Assert.Equal(26, sim.PredictSeasonalTraffic("Winter"))
