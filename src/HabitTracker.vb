@@ -92,10 +92,9 @@ Public Class HabitTracker
             Dim lines = IO.File.ReadAllLines(filePath)
             For Each line In lines
                 Dim parts = line.Split(":"c)
-                ' Lines with more than one colon are skipped, so a task name containing ':' does
-                ' not survive a save and load.
-                If parts.Length = 2 Then
-                    UserProgress(parts(0)) = Integer.Parse(parts(1))
+                ' The count follows the last colon, so a task name may contain ':'.
+                If parts.Length >= 2 Then
+                    UserProgress(String.Join(":", parts.Take(parts.Length - 1))) = Integer.Parse(parts.Last())
                 End If
             Next
             Console.WriteLine("Progress loaded from file.")
@@ -342,7 +341,7 @@ Public Class HabitTracker
     Public Function GetPersonalizedBonus(username As String) As Integer
         ' Personalized bonus based on username and user progress
         Dim hour As Integer = DateTime.Now.Hour
-        Dim userPoints As Integer = If(UserProgress.ContainsKey(username), UserProgress(username), 0)
+        Dim userPoints As Integer = UserProgress.Values.Sum()
         ' For example, 10 gives a base of 100, which becomes 120 in the morning. CInt rounds
         ' halves to even.
         Dim basePoints As Integer = userPoints * 10

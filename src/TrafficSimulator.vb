@@ -47,19 +47,21 @@ Public Class TrafficSimulator
     ' Start the simulation loop
     Public Sub StartSimulation()
         ' Due time 0 runs the first update at once, then every 1000 ms. Callbacks run on
-        ' thread-pool threads and can overlap if one update takes longer than the period.
+        ' thread-pool threads, and each update holds the vehicle list so callers' changes wait.
         SimulationTimer = New System.Threading.Timer(AddressOf UpdateSimulation, Nothing, 0, 1000) ' Update every second
         Console.WriteLine("Simulation started. Updating every second...")
     End Sub
 
     ' Core simulation logic
     Private Sub UpdateSimulation(state As Object)
-        ' Update vehicles and roads
-        UpdateVehicles()
-        ' Vehicles are counted first, so the congestion check in the same tick already sees this
-        ' tick's increments.
-        UpdateTrafficLights()
-        DetectCongestion()
+        SyncLock Vehicles
+            ' Update vehicles and roads
+            UpdateVehicles()
+            ' Vehicles are counted first, so the congestion check in the same tick already sees this
+            ' tick's increments.
+            UpdateTrafficLights()
+            DetectCongestion()
+        End SyncLock
 
         Console.WriteLine("Simulation updated.")
     End Sub
@@ -103,7 +105,9 @@ Public Class TrafficSimulator
     Public Sub AddVehicle(vehicleID As String, startingRoad As String)
         If Roads.ContainsKey(startingRoad) Then
             ' IDs are not checked for duplicates, and RemoveVehicle takes only the first match.
-            Vehicles.Add(New VehicleInfo(vehicleID, startingRoad))
+            SyncLock Vehicles
+                Vehicles.Add(New VehicleInfo(vehicleID, startingRoad))
+            End SyncLock
             Console.WriteLine($"{vehicleID} added to {startingRoad}.")
         Else
             Console.WriteLine($"Error: {startingRoad} does not exist.")
@@ -114,7 +118,9 @@ Public Class TrafficSimulator
     Public Sub RemoveVehicle(vehicleID As String)
         Dim vehicle = Vehicles.Find(Function(v) v.ID = vehicleID)
         If vehicle IsNot Nothing Then
-            Vehicles.Remove(vehicle)
+            SyncLock Vehicles
+                Vehicles.Remove(vehicle)
+            End SyncLock
             Console.WriteLine($"{vehicleID} removed from simulation.")
         Else
             Console.WriteLine($"Error: {vehicleID} not found.")
@@ -125,9 +131,11 @@ Public Class TrafficSimulator
     Public Sub ResetSimulation()
         ' Weather, accident reports, emergency vehicles and the optimization flag are kept across
         ' a reset.
-        Vehicles.Clear()
-        Roads.Clear()
-        TrafficLights.Clear()
+        SyncLock Vehicles
+            Vehicles.Clear()
+            Roads.Clear()
+            TrafficLights.Clear()
+        End SyncLock
         Console.WriteLine("Simulation reset.")
     End Sub
 
@@ -209,17 +217,18 @@ Public Class TrafficSimulator
     Public Sub SimulateWeather()
         Dim rnd As New Random()
         Dim conditions = {"Rain", "Snow", "Fog", "Clear"}
+        Dim wasClear = WeatherConditions = "Clear"
         WeatherConditions = conditions(rnd.Next(conditions.Length))
         Console.WriteLine($"Weather changed to {WeatherConditions}. Adjusting traffic parameters.")
 
-        ' Adjust road capacities based on weather
-        If WeatherConditions <> "Clear" Then
+        ' Adjust road capacities when the weather turns adverse or clears
+        If WeatherConditions <> "Clear" AndAlso wasClear Then
             For Each road In Roads.Values
                 road.Capacity *= 0.75 ' Reduce capacity by 25% in adverse weather
             Next
-        Else
+        ElseIf WeatherConditions = "Clear" AndAlso Not wasClear Then
             For Each road In Roads.Values
-                road.Capacity /= 0.75 ' Restore capacity
+                road.Capacity /= 0.75 ' Restore capacity, to within one as the cut was rounded
             Next
         End If
     End Sub
@@ -554,8 +563,8 @@ Public Class TrafficSimulator
     Public Function SimulateRoadExpansion(roadID As String, additionalCapacity As Integer) As String
         If Roads.ContainsKey(roadID) Then
             Dim originalCapacity = Roads(roadID).Capacity
-            Roads(roadID).Capacity += additionalCapacity
             Dim congestedBefore = IsRoadCongested(roadID)
+            Roads(roadID).Capacity += additionalCapacity
             Dim congestedAfter = IsRoadCongested(roadID)
             ' Capacity is restored before returning, so the road is left unchanged.
             Roads(roadID).Capacity = originalCapacity

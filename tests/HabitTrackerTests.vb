@@ -200,7 +200,7 @@ Public Class HabitTrackerTests
         Dim tracker = MakeTracker(1)
         Dim hour = DateTime.Now.Hour
         Dim expected = If(hour >= 5 AndAlso hour <= 11, 12, If(hour >= 18, 11, 10))
-        Assert.Equal(expected, tracker.GetPersonalizedBonus("Exercise"))
+        Assert.Equal(expected, tracker.GetPersonalizedBonus("Ann2026"))
         Dim utcHour = DateTime.UtcNow.Hour
         Dim bonus = If(utcHour >= 6 AndAlso utcHour <= 12, 20, If(utcHour >= 13 AndAlso utcHour <= 18, 10, If(utcHour >= 19, 15, -5)))
         Assert.Equal(bonus + 10, tracker.CalculateTimeBasedBonus("UTC"))

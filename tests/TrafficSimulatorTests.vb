@@ -40,6 +40,22 @@ Public Class TrafficSimulatorTests
         Assert.Contains("Vehicle1 removed from simulation.", printed)
         Assert.Contains("Error: Ghost not found.", printed)
         Assert.Equal(20, sim.GetTotalVehicles())
+
+        ' Vehicles come and go while the ticks run through them.
+        Dim running = MakeSimulator()
+        Capture(Sub()
+                    For i = 1 To 5000
+                        running.AddVehicle($"Car{i}", "RoadB")
+                    Next
+                    running.StartSimulation()
+                    Dim deadline = DateTime.UtcNow.AddSeconds(3)
+                    While DateTime.UtcNow < deadline
+                        running.AddVehicle("Extra", "RoadA")
+                        running.RemoveVehicle("Extra")
+                        Thread.Sleep(1)
+                    End While
+                End Sub)
+        Assert.Equal(5020, running.GetTotalVehicles())
     End Sub
 
     ' T3: with RoadA full, RoadA is congested and the other roads are empty
@@ -106,14 +122,21 @@ Public Class TrafficSimulatorTests
     <Fact>
     Sub ChangesWeather()
         Dim sim = MakeSimulator()
-        Dim printed = Capture(Sub() sim.SimulateWeather())
-        Dim weather = Text.RegularExpressions.Regex.Match(printed, "Weather changed to (\w+)\.").Groups(1).Value
+        ' Repeated draws cut a clear day's capacity once and restore it once.
+        Dim printed = Capture(Sub()
+                                  For i = 1 To 20
+                                      sim.SimulateWeather()
+                                  Next
+                              End Sub)
+        Dim weather = Text.RegularExpressions.Regex.Match(printed, "Weather changed to (\w+)\.", Text.RegularExpressions.RegexOptions.RightToLeft).Groups(1).Value
         Assert.Contains(weather, {"Rain", "Snow", "Fog", "Clear"})
         Dim dashboard = ""
         Capture(Sub() dashboard = sim.GenerateTrafficDashboard())
         Assert.Contains($"Current Weather: {weather}", dashboard)
         ' 200 predicted vehicles exceed 80% of the cut capacity (225), not of a clear day's (300 or more).
         Assert.Equal(weather <> "Clear", sim.PredictCongestion(90))
+        ' 178 predicted vehicles stay within 80% of even the cut capacity.
+        Assert.False(sim.PredictCongestion(79))
     End Sub
 
     ' T7: an emergency vehicle frees a place on its road; one on a closed road finds it full
