@@ -139,12 +139,12 @@ Public Class TrafficSimulator
         Console.WriteLine("Simulation reset.")
     End Sub
 
-    ' Function 1: Get total vehicles in the simulation
+    ' Get total vehicles in the simulation
     Public Function GetTotalVehicles() As Integer
         Return Vehicles.Count
     End Function
 
-    ' Function 2: Get average vehicle count per road
+    ' Get average vehicle count per road
     Public Function GetAverageVehiclesPerRoad() As Double
         ' Without this guard, 0 / 0 would return NaN. Counts of 20, 0 and 0 over three roads give
         ' 6.67.
@@ -152,7 +152,7 @@ Public Class TrafficSimulator
         Return Roads.Values.Sum(Function(r) r.VehicleCount) / Roads.Count
     End Function
 
-    ' Function 3: Check if a road is congested
+    ' Check if a road is congested
     Public Function IsRoadCongested(roadID As String) As Boolean
         If Roads.ContainsKey(roadID) Then
             ' Strictly greater, so a count of exactly 50 is not congested.
@@ -161,7 +161,7 @@ Public Class TrafficSimulator
         Return False ' Road not found, assume no congestion
     End Function
 
-    ' Function 4: Get the status of a specific traffic light
+    ' Get the status of a specific traffic light
     Public Function GetTrafficLightStatus(lightID As String) As String
         If TrafficLights.ContainsKey(lightID) Then
             Return If(TrafficLights(lightID).IsGreen, "Green", "Red")
@@ -169,13 +169,13 @@ Public Class TrafficSimulator
         Return "Unknown"
     End Function
 
-    ' Function 5: Check if the system is under heavy traffic
+    ' Check if the system is under heavy traffic
     Public Function IsSystemUnderHeavyTraffic() As Boolean
         Dim totalVehicles = GetTotalVehicles()
         Return totalVehicles > Roads.Count * 0.5
     End Function
 
-    ' Function 6: Estimate time to travel to a destination
+    ' Estimate time to travel to a destination
     Public Function EstimateTravelTime(vehicleID As String) As Integer
         Dim vehicle = Vehicles.Find(Function(v) v.ID = vehicleID)
         If vehicle IsNot Nothing AndAlso Roads.ContainsKey(vehicle.CurrentRoad) Then
@@ -186,14 +186,14 @@ Public Class TrafficSimulator
         Return -1 ' Vehicle not found
     End Function
 
-    ' Function 7: Find the least congested route
+    ' Find the least congested route
     Public Function FindLeastCongestedRoad() As String
         ' Ties go to whichever road the dictionary enumerates first.
         Dim leastCongested = Roads.Values.OrderBy(Function(r) r.VehicleCount).FirstOrDefault()
         Return If(leastCongested IsNot Nothing, leastCongested.ID, "None")
     End Function
 
-    ' Function 21: Get a summary report of the simulation
+    ' Get a summary report of the simulation
     Public Function GetSimulationReport() As String
         Dim report As New System.Text.StringBuilder()
         report.AppendLine("=== Simulation Report ===")
@@ -213,7 +213,7 @@ Public Class TrafficSimulator
         Return report.ToString()
     End Function
 
-    ' Enhancement 1: Add variable weather conditions affecting traffic
+    ' Add variable weather conditions affecting traffic
     Public Sub SimulateWeather()
         Dim rnd As New Random()
         Dim conditions = {"Rain", "Snow", "Fog", "Clear"}
@@ -243,7 +243,7 @@ Public Class TrafficSimulator
         End If
     End Sub
 
-    ' Enhancement 2: Emergency vehicle priority system
+    ' Emergency vehicle priority system
     Public Sub PrioritizeEmergencyVehicles()
         For Each vehicle In EmergencyVehicles.Values
             Dim road = Roads(vehicle.CurrentRoad)
@@ -256,7 +256,7 @@ Public Class TrafficSimulator
         Next
     End Sub
 
-    ' Enhancement 4: Real-time accident report system
+    ' Real-time accident report system
     Public Sub ReportAccident(vehicleID As String, roadID As String, severity As Integer)
         Dim accident = New With {.VehicleID = vehicleID, .RoadID = roadID, .Severity = severity}
         AccidentReports.Add(accident)
@@ -278,7 +278,7 @@ Public Class TrafficSimulator
         Next
     End Sub
 
-    ' Enhancement 6: AI-based traffic optimization
+    ' AI-based traffic optimization
     Public Sub EnableAIOptimization()
         OptimizationEnabled = True
         Console.WriteLine("AI-based traffic optimization enabled.")
@@ -304,7 +304,7 @@ Public Class TrafficSimulator
         Next
     End Sub
 
-    ' Enhancement 7: Road closure feature
+    ' Road closure feature
     Public Sub CloseRoad(roadID As String, durationInSeconds As Integer)
         If Roads.ContainsKey(roadID) Then
             Dim originalCapacity = Roads(roadID).Capacity
@@ -321,14 +321,14 @@ Public Class TrafficSimulator
         End If
     End Sub
 
-    ' Enhancement 8: Real-time notifications for drivers
+    ' Real-time notifications for drivers
     Public Sub NotifyDrivers(message As String)
         For Each vehicle In Vehicles
             Console.WriteLine($"Alert to {vehicle.ID}: {message}")
         Next
     End Sub
 
-    ' Enhancement 14: Peak hour detection and adjustments
+    ' Peak hour detection and adjustments
     Public Sub DetectPeakHours()
         Dim peakHours = New Integer() {7, 8, 17, 18}
         Dim currentHour = DateTime.Now.Hour
@@ -343,7 +343,7 @@ Public Class TrafficSimulator
         End If
     End Sub
 
-    ' Enhancement 21: Congestion prediction
+    ' Congestion prediction
     Public Function PredictCongestion(inMinutes As Integer) As Boolean
         ' The growth is linear, not compounded. 20 vehicles in 5 minutes gives 30, against 80% of
         ' the summed capacity (240 for 100, 150 and 50).
@@ -351,7 +351,7 @@ Public Class TrafficSimulator
         Return predictedVehicles > Roads.Values.Sum(Function(r) r.Capacity) * 0.8 ' Congestion threshold
     End Function
 
-    ' Enhancement 23: Safety indicator for accidents
+    ' Safety indicator for accidents
     Public Function CalculateSafetyIndicator(accident As Object) As Double
         Dim road = Roads(accident.RoadID)
         ' Severity 4 on a road holding 20 vehicles gives 16.
@@ -360,7 +360,7 @@ Public Class TrafficSimulator
         Return impactFactor
     End Function
 
-    ' Enhancement 24: Weather prediction integration
+    ' Weather prediction integration
     Public Function PredictTravelTimeWithWeather(vehicleID As String) As Integer
         Dim baseTime = EstimateTravelTime(vehicleID)
         Select Case WeatherConditions
@@ -388,7 +388,7 @@ Public Class TrafficSimulator
         Return If(mostCongested.Value IsNot Nothing, mostCongested.Key, "None")
     End Function
 
-    ' Enhancement 30: Heatmap visualization for traffic density
+    ' Heatmap visualization for traffic density
     Public Function GenerateTrafficDensityHeatmap() As String
         Dim heatmap As New StringBuilder()
         heatmap.AppendLine("=== Traffic Heatmap ===")
@@ -401,7 +401,7 @@ Public Class TrafficSimulator
         Return heatmap.ToString()
     End Function
 
-    ' Enhancement 33: Load balancing for emergency conditions
+    ' Load balancing for emergency conditions
     Public Function CheckEmergencyCongestion() As Boolean
         For Each vehicle In EmergencyVehicles.Values
             Dim road = Roads(vehicle.CurrentRoad)
@@ -413,7 +413,7 @@ Public Class TrafficSimulator
         Return False
     End Function
 
-    ' Enhancement 36: Smart traffic assistant for individual vehicles
+    ' Smart traffic assistant for individual vehicles
     Public Function SuggestAlternateRoute(vehicleID As String) As String
         Dim vehicle = Vehicles.Find(Function(v) v.ID = vehicleID)
         ' vehicleID must exist. Otherwise Find returns Nothing and reading CurrentRoad throws
@@ -422,7 +422,7 @@ Public Class TrafficSimulator
         Return If(alternateRoad IsNot Nothing, alternateRoad.ID, "No alternate route available")
     End Function
 
-    ' Enhancement 40: Integration with virtual toll booths
+    ' Integration with virtual toll booths
     Public Function SimulateTollBoothCongestion() As Double
         Dim totalVehicles = TrafficLights.Values.Sum(Function(l) l.GreenDuration + l.RedDuration)
         Dim tollBoothLoad = TrafficLights.Values.Sum(Function(l) l.GreenDuration)
@@ -431,7 +431,7 @@ Public Class TrafficSimulator
         Return (tollBoothLoad / totalVehicles) * 100
     End Function
 
-    ' Enhancement 46: Autonomous rerouting during congestion
+    ' Autonomous rerouting during congestion
     Public Function RerouteVehiclesDuringCongestion() As String
         Dim reroutedCount As Integer = 0
 
@@ -452,7 +452,7 @@ Public Class TrafficSimulator
         Return $"Rerouted {reroutedCount} vehicles due to congestion."
     End Function
 
-    ' Enhancement 48: Predict traffic light queue lengths
+    ' Predict traffic light queue lengths
     Public Function PredictQueueLength(lightID As String) As Integer
         Dim vehiclesWaiting = Vehicles.Where(Function(v) v.CurrentRoad = lightID).Count()
         If TrafficLights.ContainsKey(lightID) Then
@@ -466,7 +466,7 @@ Public Class TrafficSimulator
         End If
     End Function
 
-    ' Enhancement 49: Environmental impact monitoring (CO2 output)
+    ' Environmental impact monitoring (CO2 output)
     Public Function CalculateCarbonEmissions() As Double
         Dim totalEmissions As Double = 0
         For Each road In Roads.Values
@@ -478,7 +478,7 @@ Public Class TrafficSimulator
         Return totalEmissions
     End Function
 
-    ' Enhancement 50: Traffic anomaly detection
+    ' Traffic anomaly detection
     Public Function DetectTrafficAnomalies() As List(Of String)
         Dim anomalies As New List(Of String)
         Dim average = GetAverageVehiclesPerRoad()
@@ -492,7 +492,7 @@ Public Class TrafficSimulator
         Return anomalies
     End Function
 
-    ' Enhancement 56: Dynamic route optimization for regional planning
+    ' Dynamic route optimization for regional planning
     Public Function OptimizeRouteForRegion(startRoad As String, endRoad As String) As String
         Dim graph As New Dictionary(Of String, Dictionary(Of String, Integer))
         For Each road In Roads.Keys
@@ -530,7 +530,7 @@ Public Class TrafficSimulator
         Return $"Optimized route from {startRoad} to {endRoad}: Distance {distances(endRoad)}"
     End Function
 
-    ' Enhancement 59: Dashboard for real-time traffic analytics
+    ' Dashboard for real-time traffic analytics
     Public Function GenerateTrafficDashboard() As String
         Dim dashboard As New StringBuilder()
         dashboard.AppendLine("=== Real-Time Traffic Dashboard ===")
@@ -653,7 +653,7 @@ Public Class TrafficSimulator
         Return optimized
     End Function
 
-    ' Enhancement 62: Heatmap of driver satisfaction based on traffic conditions
+    ' Heatmap of driver satisfaction based on traffic conditions
     Public Function GenerateDriverSatisfactionHeatmap() As String
         Dim heatmap As New StringBuilder()
         heatmap.AppendLine("=== Driver Satisfaction Heatmap ===")
@@ -667,7 +667,7 @@ Public Class TrafficSimulator
         Return heatmap.ToString()
     End Function
 
-    ' Enhancement 63: Simulation of traffic congestion after implementing a toll
+    ' Simulation of traffic congestion after implementing a toll
     Public Function SimulateTollImpactOnCongestion(tollRate As Double) As Dictionary(Of String, Integer)
         Dim reducedCongestion As New Dictionary(Of String, Integer)
         For Each road In Roads.Values
@@ -681,7 +681,7 @@ Public Class TrafficSimulator
         Return reducedCongestion
     End Function
 
-    ' Enhancement 64: Predictive maintenance of roads
+    ' Predictive maintenance of roads
     Public Function PredictRoadMaintenanceNeeds() As List(Of String)
         Dim maintenanceNeeds As New List(Of String)
         For Each road In Roads.Values
@@ -695,7 +695,7 @@ Public Class TrafficSimulator
         Return maintenanceNeeds
     End Function
 
-    ' Enhancement 70: Impact of autonomous vehicles on traffic efficiency
+    ' Impact of autonomous vehicles on traffic efficiency
     Public Function SimulateAutonomousVehiclesImpact(autonomousPercentage As Double) As Double
         Dim totalVehicles As Integer = Vehicles.Count
         ' The assignment rounds to Integer. With 20 vehicles at 50%, 10 are autonomous, so 8 + 2 =
