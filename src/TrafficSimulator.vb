@@ -424,11 +424,11 @@ Public Class TrafficSimulator
 
     ' Integration with virtual toll booths
     Public Function SimulateTollBoothCongestion() As Double
-        Dim totalVehicles = TrafficLights.Values.Sum(Function(l) l.GreenDuration + l.RedDuration)
+        Dim totalCycleDuration = TrafficLights.Values.Sum(Function(l) l.GreenDuration + l.RedDuration)
         Dim tollBoothLoad = TrafficLights.Values.Sum(Function(l) l.GreenDuration)
         ' Share of the total cycle spent green. 30 / (30 + 20) gives 60. With no lights the result
         ' is 0 / 0, which is NaN.
-        Return (tollBoothLoad / totalVehicles) * 100
+        Return (tollBoothLoad / totalCycleDuration) * 100
     End Function
 
     ' Autonomous rerouting during congestion
