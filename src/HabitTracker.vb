@@ -529,8 +529,7 @@ Public Class HabitTracker
         Dim fullName As String = executingAssembly.FullName
         ' The text before the first comma of FullName is the simple assembly name.
         Dim assemblyName As String = fullName.Split(","c)(0)
-        Dim manager As Object = New System.Resources.ResourceManager($"{assemblyName}.g", executingAssembly)
-        Return manager
+        Return New System.Resources.ResourceManager($"{assemblyName}.g", executingAssembly)
     End Function
 
     'Picks a random selection of tasks

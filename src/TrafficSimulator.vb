@@ -195,7 +195,7 @@ Public Class TrafficSimulator
 
     ' Get a summary report of the simulation
     Public Function GetSimulationReport() As String
-        Dim report As New System.Text.StringBuilder()
+        Dim report As New StringBuilder()
         report.AppendLine("=== Simulation Report ===")
         report.AppendLine($"Total Vehicles: {GetTotalVehicles()}")
         report.AppendLine($"Average Vehicle Count: {GetAverageVehiclesPerRoad():F2}")
