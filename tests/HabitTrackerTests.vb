@@ -1,6 +1,6 @@
-' Tests of the HabitTracker jobs, H1 to H12 in the jobs list
+' Tests of the HabitTracker jobs
 Public Class HabitTrackerTests
-    ' H1: defaults without the files, the files when present, and a second InitializeGame loads afresh
+    ' Defaults without the files, the files when present, and a second InitializeGame loads afresh
     <Fact>
     Sub StartsGameFromFilesOrDefaults()
         Dim tracker As HabitTracker = Nothing
@@ -36,7 +36,7 @@ Public Class HabitTrackerTests
         Assert.Equal(0.35, tracker.GetProductivityScore(), 6)
     End Sub
 
-    ' H2: tasks are added once, unknown names are refused, and a reset clears the progress
+    ' Tasks are added once, unknown names are refused, and a reset clears the progress
     <Fact>
     Sub TracksTasks()
         Dim tracker = MakeTracker()
@@ -63,7 +63,7 @@ Public Class HabitTrackerTests
         Assert.Equal(0, tracker.CalculatePoints())
     End Sub
 
-    ' H3: progress saved to a file comes back in another tracker; a missing file is reported
+    ' Progress saved to a file comes back in another tracker; a missing file is reported
     <Fact>
     Sub SavesAndLoadsProgress()
         Dim saved = MakeTracker(3, 2)
@@ -80,7 +80,7 @@ Public Class HabitTrackerTests
         Assert.Equal("Top Task: Exercise (Completed 3 times)", loaded.GetTopTaskHighlight())
     End Sub
 
-    ' H4: exported JSON imports into another tracker; a count too large for Integer is refused
+    ' Exported JSON imports into another tracker; a count too large for Integer is refused
     <Fact>
     Sub ExportsAndImportsJson()
         Dim json = MakeTracker(3, 2).ExportUserDataToJson()
@@ -95,7 +95,7 @@ Public Class HabitTrackerTests
         Assert.Contains("JSON import failed: Invalid format.", printed)
     End Sub
 
-    ' H5: 170 points reach level 1, the first badge and reward, and the Silver Trophy is next
+    ' 170 points reach level 1, the first badge and reward, and the Silver Trophy is next
     <Fact>
     Sub GivesPointsLevelsAndRewards()
         Dim tracker = MakeTracker(12, 5)
@@ -119,7 +119,7 @@ Public Class HabitTrackerTests
         Assert.Equal(3, top.CalculateLevel())
     End Sub
 
-    ' H6: the reports show 9 completions, 90 points and a streak bonus of 5 a day of the longest streak
+    ' The reports show 9 completions, 90 points and a streak bonus of 5 a day of the longest streak
     <Fact>
     Sub ReportsProgress()
         Dim tracker = MakeTracker(3, 6)
@@ -137,7 +137,7 @@ Public Class HabitTrackerTests
         Assert.Equal("No tasks completed yet.", MakeTracker().GetTopTaskHighlight())
     End Sub
 
-    ' H7: advice, difficulty and estimates follow the completions
+    ' Advice, difficulty and estimates follow the completions
     <Fact>
     Sub GivesAdviceAndEstimates()
         Dim tracker = MakeTracker(6, 3)
@@ -158,7 +158,7 @@ Public Class HabitTrackerTests
         Assert.Equal(New Dictionary(Of String, Integer) From {{"Exercise", 6}, {"Read a Book", 3}}, tracker.SuggestOptimalTaskOrder())
     End Sub
 
-    ' H8: a friend is compared by completions, as on the leaderboard
+    ' A friend is compared by completions, as on the leaderboard
     <Fact>
     Sub ComparesWithFriends()
         Dim tracker = MakeTracker(6, 3)
@@ -173,7 +173,7 @@ Public Class HabitTrackerTests
         Assert.Matches("1\. Ann: 12 points\r?\n2\. You: 9 points\r?\n3\. Bob: 4 points", tracker.CompareWithFriendsLeaderboard(friends))
     End Sub
 
-    ' H9: random plans and picks stay within the task list and their bounds
+    ' Random plans and picks stay within the task list and their bounds
     <Fact>
     Sub PlansAndPicksWithinBounds()
         Dim tracker = MakeTracker(2, 1)
@@ -194,7 +194,7 @@ Public Class HabitTrackerTests
         Assert.InRange(tracker.GenerateDailyChallengeReward(), 0, 2)
     End Sub
 
-    ' H10: the bonuses follow the hour of the day
+    ' The bonuses follow the hour of the day
     <Fact>
     Sub GivesTimeOfDayBonuses()
         Dim tracker = MakeTracker(1)
@@ -206,7 +206,7 @@ Public Class HabitTrackerTests
         Assert.Equal(bonus + 10, tracker.CalculateTimeBasedBonus("UTC"))
     End Sub
 
-    ' H11: usernames are 3 to 20 letters or digits
+    ' Usernames are 3 to 20 letters or digits
     <Fact>
     Sub ValidatesUsernames()
         Dim tracker = MakeTracker()
@@ -215,7 +215,7 @@ Public Class HabitTrackerTests
         Assert.False(tracker.ValidateUsername("ann_smith"))
     End Sub
 
-    ' H12: feedback is rated by its positive and negative words
+    ' Feedback is rated by its positive and negative words
     <Fact>
     Sub RatesFeedback()
         Dim feedback As New Dictionary(Of String, String) From {

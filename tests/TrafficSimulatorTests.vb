@@ -1,6 +1,6 @@
-' Tests of the TrafficSimulator jobs, T1 to T12 in the jobs list
+' Tests of the TrafficSimulator jobs
 Public Class TrafficSimulatorTests
-    ' T1: the loop counts vehicles, toggles the light and reports congestion, and goes on after a collection
+    ' The loop counts vehicles, toggles the light and reports congestion, and goes on after a collection
     <Fact>
     Sub RunsAndResetsSimulation()
         Dim sim = MakeSimulator()
@@ -25,7 +25,7 @@ Public Class TrafficSimulatorTests
         Assert.Equal(20, idle.GetTotalVehicles())
     End Sub
 
-    ' T2: vehicles join existing roads only, and unknown IDs are reported
+    ' Vehicles join existing roads only, and unknown IDs are reported
     <Fact>
     Sub AddsAndRemovesVehicles()
         Dim sim = MakeSimulator()
@@ -58,7 +58,7 @@ Public Class TrafficSimulatorTests
         Assert.Equal(5020, running.GetTotalVehicles())
     End Sub
 
-    ' T3: with RoadA full, RoadA is congested and the other roads are empty
+    ' With RoadA full, RoadA is congested and the other roads are empty
     <Fact>
     Sub ReportsRoadAndLightStatus()
         Dim sim = Filled.Value
@@ -75,7 +75,7 @@ Public Class TrafficSimulatorTests
         Assert.Equal("None", New TrafficSimulator().FindMostCongestedRoad())
     End Sub
 
-    ' T4: the reports read RoadA full at 100 and the other roads empty
+    ' The reports read RoadA full at 100 and the other roads empty
     <Fact>
     Sub ReportsTraffic()
         Dim sim = Filled.Value
@@ -102,7 +102,7 @@ Public Class TrafficSimulatorTests
         Assert.Empty(sim.PredictRoadMaintenanceNeeds())
     End Sub
 
-    ' T5: travel times count the vehicles ahead, and congested vehicles move to a road with room
+    ' Travel times count the vehicles ahead, and congested vehicles move to a road with room
     <Fact>
     Sub EstimatesTravelAndRoutes()
         Dim sim = FillRoadA(MakeSimulator())
@@ -118,7 +118,7 @@ Public Class TrafficSimulatorTests
         Assert.Contains("Vehicle1 rerouted from RoadA to RoadB.", printed)
     End Sub
 
-    ' T6: adverse weather cuts road capacity by a quarter, which brings congestion forward
+    ' Adverse weather cuts road capacity by a quarter, which brings congestion forward
     <Fact>
     Sub ChangesWeather()
         Dim sim = MakeSimulator()
@@ -139,7 +139,7 @@ Public Class TrafficSimulatorTests
         Assert.False(sim.PredictCongestion(79))
     End Sub
 
-    ' T7: an emergency vehicle frees a place on its road; one on a closed road finds it full
+    ' An emergency vehicle frees a place on its road; one on a closed road finds it full
     <Fact>
     Sub PrioritizesEmergencyVehicles()
         Dim sim = FillRoadA(MakeSimulator())
@@ -164,7 +164,7 @@ Public Class TrafficSimulatorTests
         Assert.Single(sim.PredictRoadMaintenanceNeeds())
     End Sub
 
-    ' T8: accidents are logged, the light ones resolved, and they raise the road's risk
+    ' Accidents are logged, the light ones resolved, and they raise the road's risk
     <Fact>
     Sub HandlesAccidents()
         Dim sim = Filled.Value
@@ -189,7 +189,7 @@ Public Class TrafficSimulatorTests
         Assert.Contains("Error: Road Nowhere not found.", printed)
     End Sub
 
-    ' T9: light timings follow the optimization and the traffic, and queues the red share of the waiting vehicles
+    ' Light timings follow the optimization and the traffic, and queues the red share of the waiting vehicles
     <Fact>
     Sub TimesTrafficLights()
         Dim sim = MakeSimulator()
@@ -222,7 +222,7 @@ Public Class TrafficSimulatorTests
         Assert.True(sim.SimulateTollBoothCongestion() > 60)
     End Sub
 
-    ' T10: a closed road reopens at the capacity it had; an expansion leaves the road as it was
+    ' A closed road reopens at the capacity it had; an expansion leaves the road as it was
     <Fact>
     Sub ClosesAndExpandsRoads()
         Dim sim = MakeSimulator()
@@ -240,7 +240,7 @@ Public Class TrafficSimulatorTests
         Assert.False(sim.PredictCongestion(100))
     End Sub
 
-    ' T11: every driver is alerted, and peak hours add two vehicles
+    ' Every driver is alerted, and peak hours add two vehicles
     <Fact>
     Sub AlertsDriversAndDetectsPeakHours()
         Dim sim = MakeSimulator()
@@ -252,7 +252,7 @@ Public Class TrafficSimulatorTests
         Assert.Equal(If(peak, 22, 20), sim.GetTotalVehicles())
     End Sub
 
-    ' T12: the what-if predictions scale the fleet and the counted vehicles
+    ' The what-if predictions scale the fleet and the counted vehicles
     <Fact>
     Sub PredictsWhatIf()
         Dim sim = Filled.Value
